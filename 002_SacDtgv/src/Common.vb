@@ -58,7 +58,9 @@ Public Class DgvMCboTextBoxCell
     ''' edited.
     ''' </summary>
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        ' Mono's DataGridViewTextBoxCell swaps in its own TextBox editor here, so under Mono only
+        ' this cell's own editor setup runs; its grid applies the rest after this call.
+        If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         Dim ctlTextBox As MultiComboCellTextBox = CType(DataGridView.EditingControl, MultiComboCellTextBox)
         If (ctlTextBox IsNot Nothing) Then
 
@@ -375,7 +377,9 @@ Public Class DgvTextBoxCell
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
 
 
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        ' Mono's DataGridViewTextBoxCell swaps in its own TextBox editor here, so under Mono only
+        ' this cell's own editor setup runs; its grid applies the rest after this call.
+        If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         ' Set the value of the editing control to the current cell value.
         Dim ctlTextBox As NumericCellTextBox = CType(DataGridView.EditingControl, NumericCellTextBox)
         If (ctlTextBox IsNot Nothing) Then

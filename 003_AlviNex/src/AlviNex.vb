@@ -8,7 +8,7 @@ Imports System.Runtime.CompilerServices
 ''' </summary>
 Public Class AlviNex
 #Region "FILTER dataTable - string - Datatable "
-    Public Function FilterDataTableSkipTake(dt As DataTable, TrangHienTaiIn, SoDongIn) As DataTable
+    Public Function FilterDataTableSkipTake(dt As DataTable, TrangHienTaiIn As Object, SoDongIn As Object) As DataTable
         ' Option Strict is off, so these Doubles are narrowed to Integer for Skip and Take using
         ' banker's rounding: 2.5 becomes 2.
         Dim TrangHienTai As Double = ConvertToDouble(TrangHienTaiIn)
@@ -78,7 +78,7 @@ Public Class AlviNex
     End Function
 #End Region
 #Region "Distinct - Remove Column- Datatable "
-    Public Function DistinctDatabase(_Datatable As DataTable, TenCotIn) As DataTable
+    Public Function DistinctDatabase(_Datatable As DataTable, TenCotIn As Object) As DataTable
         Dim TenCot As String = ConvertToString(TenCotIn)
         ' Distinct - Remove Column  
         Dim dt As DataTable = Nothing
@@ -98,7 +98,7 @@ Public Class AlviNex
     End Function
 
 
-    Public Function RemoveColumnDatatable(_dt As DataTable, _ArrayCotIn) As DataTable
+    Public Function RemoveColumnDatatable(_dt As DataTable, _ArrayCotIn As Object) As DataTable
         Dim _ArrayCot As String = ConvertToString(_ArrayCotIn)
         ' Distinct - Remove Column  
         Dim dt As DataTable = Nothing
@@ -130,7 +130,7 @@ Public Class AlviNex
 
 #End Region
 #Region "FILTER dataTable - string - Datatable "
-    Public Function Filter_Database(_Datatable As DataTable, _DieuKienIn) As DataTable
+    Public Function Filter_Database(_Datatable As DataTable, _DieuKienIn As Object) As DataTable
         Dim _DieuKien As String = ConvertToString(_DieuKienIn)
         Dim _Data_Table_1 As DataTable = Nothing
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
@@ -157,7 +157,7 @@ Public Class AlviNex
 #Region "Get value if"
 
 #Region "Check value If"
-    Public Function Check_String1If_ExistDatatable(_Datatable As DataTable, _FieldCompareIn, _VarCompareIn) As Boolean
+    Public Function Check_String1If_ExistDatatable(_Datatable As DataTable, _FieldCompareIn As Object, _VarCompareIn As Object) As Boolean
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         ' An empty search value always answers False, even when cells are empty.
@@ -185,7 +185,7 @@ Public Class AlviNex
         End If
         Return False
     End Function
-    Public Function Check_String2If_ExistDatatable(_Datatable As DataTable, _FieldCompare1In, _VarCompare1In, _FieldCompare2In, _VarCompare2In) As Boolean
+    Public Function Check_String2If_ExistDatatable(_Datatable As DataTable, _FieldCompare1In As Object, _VarCompare1In As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Boolean
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
         Dim _VarCompare1 As String = ConvertToString(_VarCompare1In)
         Dim _FieldCompare2 As String = ConvertToString(_FieldCompare2In)
@@ -214,7 +214,7 @@ Public Class AlviNex
 
 #End Region
 #Region "Get_Value2If_FromDataTable - GiaTriTra_If1  "
-    Public Function Get_Value2If_FromDataTable_string(_Datatable As DataTable, _FieldReturnIn, _FieldCompare1In, _VarCompare1In, _FieldCompare2In, _VarCompare2In) As String
+    Public Function Get_Value2If_FromDataTable_string(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1In As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As String
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
         Dim _VarCompare1 As String = ConvertToString(_VarCompare1In)
         Dim _FieldCompare2 As String = ConvertToString(_FieldCompare2In)
@@ -235,7 +235,7 @@ Public Class AlviNex
         Return ""
 
     End Function
-    Public Function Get_ValueIf_Double_FromDataTable_Allstring(_Datatable As DataTable, _FieldCompareIn, _VarCompareIn) As String
+    Public Function Get_ValueIf_Double_FromDataTable_Allstring(_Datatable As DataTable, _FieldCompareIn As Object, _VarCompareIn As Object) As String
         Dim _VarCompare As Double = ConvertToDouble(_VarCompareIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim dt As DataTable
@@ -248,7 +248,7 @@ Public Class AlviNex
                 Dim query = _Datatable.AsEnumerable.Where(Function(c) c.Field(Of Double?)(_FieldCompare) = _VarCompare)
                 ' Nếu có giá trị thì tạo DataTable
                 If query.Any Then
-                    dt = query.CopyToDataTable(Of DataRow)()
+                    dt = query.CopyToDataTable()
                 End If
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     Dim TraVe As String = ""
@@ -269,7 +269,7 @@ Public Class AlviNex
         End If
         Return ""
     End Function
-    Public Function Get_ValueIf_String_FromDataTable_Allstring(_Datatable As DataTable, _FieldCompareIn, _VarCompareIn) As String
+    Public Function Get_ValueIf_String_FromDataTable_Allstring(_Datatable As DataTable, _FieldCompareIn As Object, _VarCompareIn As Object) As String
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
         Dim dt As DataTable
@@ -283,7 +283,7 @@ Public Class AlviNex
 
 
                 If query.Any Then
-                    dt = query.CopyToDataTable(Of DataRow)()
+                    dt = query.CopyToDataTable()
                 End If
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     Dim TraVe As String = ""
@@ -306,7 +306,7 @@ Public Class AlviNex
         Return ""
     End Function
 
-    Public Function Get_Value1If_FromDataTable_string(_Datatable As DataTable, _FieldReturnIn, _FieldCompareIn, _VarCompareIn) As String
+    Public Function Get_Value1If_FromDataTable_string(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompareIn As Object, _VarCompareIn As Object) As String
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
@@ -325,7 +325,7 @@ Public Class AlviNex
         End If
         Return ""
     End Function
-    Public Function Get_Value2If_FromDataTable_Double_StartWith(_Datatable As DataTable, _FieldReturnIn, _FieldCompare1In, _VarCompare1In, _FieldCompare2In, _VarCompare2In) As Double
+    Public Function Get_Value2If_FromDataTable_Double_StartWith(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1In As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
         Dim _VarCompare1 As String = ConvertToString(_VarCompare1In)
@@ -348,7 +348,7 @@ Public Class AlviNex
         Return 0
 
     End Function
-    Public Function Get_Value2If_FromDataTable_Double(_Datatable As DataTable, _FieldReturnIn, _FieldCompare1In, _VarCompare1In, _FieldCompare2In, _VarCompare2In) As Double
+    Public Function Get_Value2If_FromDataTable_Double(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1In As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
         Dim _VarCompare1 As String = ConvertToString(_VarCompare1In)
@@ -374,7 +374,7 @@ Public Class AlviNex
     ''' With no declared type this returns Object: the matched text as a String, Nothing when no row
     ''' matches, or the Integer 0 for an empty search value, a missing table or an error.
     ''' </summary>
-    Public Function Get_Value1If_FromDataTable_Object(_Datatable As DataTable, _FieldReturnIn, _FieldCompareIn, _VarCompareIn)
+    Public Function Get_Value1If_FromDataTable_Object(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompareIn As Object, _VarCompareIn As Object)
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
@@ -392,7 +392,7 @@ Public Class AlviNex
         End If
         Return 0
     End Function
-    Public Function Get_Value1If_FromDataTable_Double(_Datatable As DataTable, _FieldReturnIn, _FieldCompareIn, _VarCompareIn) As Double
+    Public Function Get_Value1If_FromDataTable_Double(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompareIn As Object, _VarCompareIn As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
@@ -418,7 +418,7 @@ Public Class AlviNex
 #End Region
 #Region "GetSum - Else "
 
-    Public Function Get_Sum1If_Startwith_from_datatable(_Datatable As DataTable, _FieldReturnIn, _FieldCompareIn, _VarCompareIn) As Double
+    Public Function Get_Sum1If_Startwith_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompareIn As Object, _VarCompareIn As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
@@ -440,7 +440,7 @@ Public Class AlviNex
         End If
         Return 0
     End Function
-    Public Function Get_Sum_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn) As Double
+    Public Function Get_Sum_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
             Try
@@ -455,7 +455,7 @@ Public Class AlviNex
         End If
         Return 0
     End Function
-    Public Function Get_Sum1If_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn, _FieldCompareIn, _VarCompareIn) As Double
+    Public Function Get_Sum1If_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompareIn As Object, _VarCompareIn As Object) As Double
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _varcompare As Double = ConvertToDouble(_VarCompareIn)
@@ -477,7 +477,7 @@ Public Class AlviNex
         Return 0
     End Function
 
-    Public Function Get_Sum2If_Var1_Double_Var2_String_from_datatable(_Datatable As DataTable, _FieldReturnIn, _FieldCompare1In, _VarCompare1, _FieldCompare2In, _VarCompare2In) As Double
+    Public Function Get_Sum2If_Var1_Double_Var2_String_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1 As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
         Dim _VarCompare_1 = _VarCompare1
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
@@ -495,7 +495,7 @@ Public Class AlviNex
         End If
         Return 0
     End Function
-    Public Function Get_Sum2If_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn, _FieldCompare1In, _VarCompare1, _FieldCompare2In, _VarCompare2In) As Double
+    Public Function Get_Sum2If_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1 As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
         Dim _VarCompare_1 = _VarCompare1
         Dim _VarCompare2 As Double = ConvertToDouble(_VarCompare2In)
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
