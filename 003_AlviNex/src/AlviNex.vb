@@ -245,7 +245,7 @@ Public Class AlviNex
                 ' Field(Of Double?) needs the column's data type to be Double. Any other type
                 ' throws a cast error, and the method returns an empty string. Null cells never
                 ' match.
-                Dim query = _Datatable.AsEnumerable.Where(Function(c) c.Field(Of Double?)(_FieldCompare) = _VarCompare)
+                Dim query = _Datatable.AsEnumerable.Where(Function(c) If(c.Field(Of Double?)(_FieldCompare) = _VarCompare, False))
                 ' Nếu có giá trị thì tạo DataTable
                 If query.Any Then
                     dt = query.CopyToDataTable()
@@ -466,7 +466,7 @@ Public Class AlviNex
                 ' column add nothing.
                 Dim _result As Double = _Datatable _
                             .AsEnumerable() _
-                            .Where(Function(row) row.Field(Of Double?)(_FieldCompare) = _varcompare) _
+                            .Where(Function(row) If(row.Field(Of Double?)(_FieldCompare) = _varcompare, False)) _
                             .Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
 
                 Return _result
@@ -505,7 +505,7 @@ Public Class AlviNex
             Try
                 ' Only the second value goes through ConvertToDouble. Text that is blank or not a
                 ' number becomes 0, so it matches cells holding 0.
-                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare_1) AndAlso CBool(row.Field(Of Double?)(_FieldCompare2) = _VarCompare2)).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
+                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare_1) AndAlso If(row.Field(Of Double?)(_FieldCompare2) = _VarCompare2, False)).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
                 Return _result
             Catch ex As Exception
 
