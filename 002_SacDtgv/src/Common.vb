@@ -69,6 +69,7 @@ Public Class DgvMCboTextBoxCell
             Dim columcbo As DgvMulCom = TryCast(OwningColumn, DgvMulCom)
             If (columcbo IsNot Nothing) Then
                 ctlTextBox._Noidung_Taomoi = columcbo._Noidung_Taomoi
+                ctlTextBox._Mau_Noidung_Taomoi = columcbo._Mau_Noidung_Taomoi
                 ctlTextBox._Docao_Dong = columcbo._Docao_Dong
                 ctlTextBox._CotHien_Ketqua = columcbo._CotHien_Ketqua
                 ctlTextBox._MauDuongke = columcbo._MauDuongke
@@ -317,6 +318,7 @@ Public Class DgvMulCom
 
             ._Masudung = Me._Masudung
             ._Noidung_Taomoi = Me._Noidung_Taomoi
+            ._Mau_Noidung_Taomoi = Me._Mau_Noidung_Taomoi
             ._CotHien_Ketqua = Me._CotHien_Ketqua
             ._MauDuongke = Me._MauDuongke
             ._HienKengang = Me._HienKengang

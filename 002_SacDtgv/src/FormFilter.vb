@@ -6,17 +6,18 @@ Public Class FormFilter
     End Sub
 
     ''' <summary>
-    ''' KeyPreview lets these keys reach the form while TextBox1 has focus. Escape keeps the typed
-    ''' text, just like Enter.
+    ''' KeyPreview lets these keys reach the form while TextBox1 has focus. Enter keeps the typed
+    ''' text; Escape cancels with an empty one. Closing (not disposing) ends a ShowDialog the same way
+    ''' on Mono, whose owner form is enabled again only on FormClosed; that handler disposes.
     ''' </summary>
     Private Sub Filter_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 SearchText = TextBox1.Text
-                Me.Dispose()
+                Me.Close()
             Case Keys.Escape
-                SearchText = Me.TextBox1.Text
-                Me.Dispose()
+                SearchText = ""
+                Me.Close()
         End Select
     End Sub
 

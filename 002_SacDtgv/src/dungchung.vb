@@ -1,6 +1,7 @@
-Module dungchung
+Public Module dungchung
     ''' <summary>
-    ''' One value shared process-wide, overwritten by each FormFilter on Enter or Escape.
+    ''' One value shared process-wide, overwritten by each FormFilter: the typed text on Enter, ""
+    ''' on Escape.
     ''' </summary>
     Public SearchText As String = ""
 End Module

@@ -56,7 +56,13 @@ Public Class Sac_Cbo
         ' cbSize must hold the structure size before the call, or GetComboBoxInfo fails and the
         ' handle is not stored.
         info.cbSize = Marshal.SizeOf(info)
-        Dim b As Boolean = GetComboBoxInfo(Me.Handle, info)
+        Dim b As Boolean = False
+        ' Off Windows (Mono) user32 has no GetComboBoxInfo; an exception here would cut short the
+        ' base ComboBox's own handle set-up, which raises this event.
+        Try
+            b = GetComboBoxInfo(Me.Handle, info)
+        Catch ex As TypeLoadException
+        End Try
         If b Then
             ' Save the handle.
             hWndComboListBox = info.hwndList
@@ -836,7 +842,9 @@ Public Class Sac_Cbo
             SendKeys.Send(vbTab)
         End If
 
-        MyBase.OnKeyDown(e)
+        ' A key handled above goes no further: Mono's ComboBox moves the selection on Up/Down in
+        ' its own KeyDown handler whether or not the key was handled.
+        If Not e.Handled Then MyBase.OnKeyDown(e)
 
     End Sub
     Protected Overrides Sub OnKeyUp(ByVal e As System.Windows.Forms.KeyEventArgs)
@@ -912,9 +920,10 @@ Public Class Sac_Cbo
                     Case Else
                         Select Case Me.Text
                             ' Text equal to the create-new caption is not a value; it only clears
-                            ' the selection.
+                            ' the selection. Entry 0 itself is left to OnSelectedIndexChanged, which
+                            ' Mono raises after this text change.
                             Case Noidung_Taomoi
-                                SelectedIndex = -1
+                                If SelectedIndex <> 0 Then SelectedIndex = -1
                             Case Else
                                 Ketqua = Find_Value_fromString(Me.Text)
                         End Select
