@@ -3,7 +3,6 @@
 Module Program
     Sub Main()
         Application.EnableVisualStyles()
-        AddHandler Application.ThreadException, Sub(sender, e) Console.Error.WriteLine(e.Exception.Message)
         Dim table As New DataTable
         table.Columns.Add("Ma")
         table.Columns.Add("Ten")
@@ -14,24 +13,26 @@ Module Program
         table.Rows.Add("B02", "Da Nang", 5000)
         table.Rows.Add("C01", "Can Tho", 42000)
 
-        Dim form As New Form With {.Text = "FormsExample", .Width = 520, .Height = 320, .KeyPreview = True}
-        Dim ketqua As New Label With {.Left = 240, .Top = 14, .Width = 250}
-        Dim cbo As New Sac_Cbo.Sac_Cbo With {.Left = 10, .Top = 10, .Width = 220, ._CotHien_Ketqua = 1, ._Cotlay_Ketqua = 0}
+        Dim form As New Form With {.Text = "FormsExample", .Width = 520, .Height = 350}
+        Dim ketqua As New Label With {.Left = 240, .Top = 38, .Width = 250}
+        Dim cbo As New Sac_Cbo.Sac_Cbo With {.Left = 10, .Top = 34, .Width = 220, ._CotHien_Ketqua = 1, ._Cotlay_Ketqua = 0}
         cbo._Dulieu = table
         AddHandler cbo.TextChanged, Sub() ketqua.Text = "_Ketqua: " & cbo._Ketqua
         AddHandler cbo.SelectedIndexChanged, Sub() ketqua.Text = "_Ketqua: " & cbo._Ketqua
 
-        Dim grid As New DataGridView With {.Left = 10, .Top = 50, .Width = 480, .Height = 210}
+        Dim grid As New DataGridView With {.Left = 10, .Top = 74, .Width = 480, .Height = 210}
         grid.Columns.Add(New Sac_Dtgv.DgvMulCom With {.HeaderText = "Tỉnh (DgvMulCom)", .Width = 200, ._CotHien_Ketqua = 1, ._Cotlay_Ketqua = 0, ._Noidung_Taomoi = "<Thêm mới>", ._Form_Kichhoat = New Form With {.Text = "Thêm mới", .Width = 240, .Height = 120}, ._Dulieu = table})
         grid.Columns.Add(New Sac_Dtgv.NumericColumn With {.HeaderText = "Số (NumericColumn)", .Width = 200})
 
-        AddHandler form.KeyDown, Sub(sender, e)
-                                     If e.KeyCode = Keys.F3 Then
-                                         Call New Sac_Dtgv.FormFilter().ShowDialog(form)
-                                         ketqua.Text = "SearchText: " & Sac_Dtgv.SearchText
-                                     End If
-                                 End Sub
-        form.Controls.AddRange({cbo, ketqua, grid})
+        ' F3 as a menu shortcut: Mono previews a key typed in a ComboBox twice, a shortcut once.
+        Dim loc As New ToolStripMenuItem("Lọc (F3)") With {.ShortcutKeys = Keys.F3}
+        AddHandler loc.Click, Sub()
+                                  Call New Sac_Dtgv.FormFilter().ShowDialog(form)
+                                  ketqua.Text = "SearchText: " & Sac_Dtgv.SearchText
+                              End Sub
+        Dim menu As New MenuStrip
+        menu.Items.Add(loc)
+        form.Controls.AddRange({cbo, ketqua, grid, menu})
         Application.Run(form)
     End Sub
 End Module
