@@ -212,6 +212,7 @@ Public Class FormsTests
     Public Sub NumericColumnTakesOnlyNumbersAsText()
         Dim g As DataGridView = Grid(New Sac_Dtgv.NumericColumn With {._Masudung = "777"})
         Dim editor As Sac_Txt.Sac_Txt_Number = Assert.IsAssignableFrom(Of Sac_Txt.Sac_Txt_Number)(g.EditingControl)
+        Assert.Equal("NumericCellTextBox", editor.GetType().Name)
         Assert.Equal("777", editor._Masudung)
         For Each c As Char In "12a.5.x"
             Dim e As New KeyPressEventArgs(c)

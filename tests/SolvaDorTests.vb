@@ -2,6 +2,8 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Threading
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class SolvaDorTests
     Private ReadOnly S As New SolvaDor.SolvaDor
 
@@ -44,6 +46,7 @@ Public Class SolvaDorTests
 
     <Fact>
     Public Sub MoneyInWordReadsEachGroup()
+        Assert.Equal("Một triệu hai trăm năm mươi nghìn đồng.", S.MoneyInWord(1250000))
         Assert.Equal("Một trăm linh năm đồng.", S.MoneyInWord(105))
         Assert.Equal("Mười lăm đồng.", S.MoneyInWord(15))
         Assert.Equal("Hai mươi mốt đồng.", S.MoneyInWord(21))
