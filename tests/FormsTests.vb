@@ -209,6 +209,18 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub DgvMulComCompletesOnTheGridsKeyUp()
+        Dim g As DataGridView = Grid(New Sac_Dtgv.DgvMulCom With {._CotHien_Ketqua = 1, ._Dulieu = Table})
+        Dim editor As Sac_Cbo.Sac_Cbo = CType(g.EditingControl, Sac_Cbo.Sac_Cbo)
+        Raise(editor, "OnKeyPress", New KeyPressEventArgs("i"c))
+        editor.Text = "Hai"
+        editor.SelectionStart = 3
+        Raise(g, "OnKeyUp", New KeyEventArgs(Keys.I))
+        Assert.Equal("Hai Phong", editor.Text)
+        Assert.Equal(" Phong", editor.SelectedText)
+    End Sub
+
+    <Fact>
     Public Sub NumericColumnTakesOnlyNumbersAsText()
         Dim g As DataGridView = Grid(New Sac_Dtgv.NumericColumn With {._Masudung = "777"})
         Dim editor As Sac_Txt.Sac_Txt_Number = Assert.IsAssignableFrom(Of Sac_Txt.Sac_Txt_Number)(g.EditingControl)

@@ -34,9 +34,17 @@ Public Class MultiComboCellTextBox
             Return _dataGridView
         End Get
         Set(value As DataGridView)
+            ' Mono's grid hands only key-down and key-press on to its editor and raises the key-up
+            ' on itself, so under Mono the grid's key-up is passed on to this editor.
+            If _dataGridView IsNot Nothing Then RemoveHandler _dataGridView.KeyUp, AddressOf DataGridView_KeyUp
             _dataGridView = value
+            If value IsNot Nothing AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then AddHandler value.KeyUp, AddressOf DataGridView_KeyUp
         End Set
     End Property
+
+    Private Sub DataGridView_KeyUp(sender As Object, e As KeyEventArgs)
+        If _dataGridView.EditingControl Is Me Then OnKeyUp(e)
+    End Sub
 
     Public Property EditingControlFormattedValue() As Object Implements IDataGridViewEditingControl.EditingControlFormattedValue
         Get
