@@ -40,6 +40,7 @@ Public Class AlviNexTests
         Dim kept As DataTable = A.RemoveColumnDatatable(T, "Ma;Ten")
         Assert.Equal({"Ma", "Ten"}, kept.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal(5, A.RemoveColumnDatatable(T, "Ma").Columns.Count)
+        Assert.Equal({"Ten"}, A.RemoveColumnDatatable(T, "Ten;NhomHang").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal(1, A.RemoveColumnDatatable(T, "Ma;").Columns.Count)
         Assert.Equal(5, T.Columns.Count)
     End Sub

@@ -57,6 +57,13 @@ Public Class FormsTests
         Assert.Equal("A02", cbo._Ketqua)
         cbo.Text = "Hu"
         Assert.Null(cbo._Ketqua)
+        Dim intKey As New DataTable
+        intKey.Columns.Add("Ma", GetType(Integer))
+        intKey.Columns.Add("Ten")
+        intKey.Rows.Add(7, "Hue")
+        cbo._Dulieu = intKey
+        cbo.Text = "Hue"
+        Assert.Equal("7", cbo._Ketqua)
     End Sub
 
     <Fact>
@@ -87,16 +94,19 @@ Public Class FormsTests
 
     <Fact>
     Public Sub DeleteNeedsTheWholeText()
-        Dim cbo As Sac_Cbo.Sac_Cbo = Combo()
-        cbo.SelectedIndex = 0
+        Dim cbo As Sac_Cbo.Sac_Cbo = Combo("<Thêm mới>")
+        cbo.SelectedIndex = 1
         cbo.Select(0, 2)
         Dim part As New KeyEventArgs(Keys.Delete)
         Raise(cbo, "OnKeyDown", part)
         Assert.True(part.Handled)
-        Assert.Equal(0, cbo.SelectedIndex)
+        Assert.Equal(1, cbo.SelectedIndex)
         cbo.SelectAll()
         Raise(cbo, "OnKeyDown", New KeyEventArgs(Keys.Delete))
         Assert.Equal(-1, cbo.SelectedIndex)
+        Raise(cbo, "OnKeyUp", New KeyEventArgs(Keys.Delete))
+        cbo.SelectedIndex = 3
+        Assert.Equal("B01", cbo._Ketqua)
     End Sub
 
     <Fact>
@@ -194,7 +204,10 @@ Public Class FormsTests
         Assert.Same(taoMoi, editor.FormActive)
         Assert.Equal(7, editor._Docao_Dong)
         Assert.Equal(4, editor.Items.Count)
+        Dim raised As Integer = 0
+        AddHandler editor.SelectedIndexChanged, Sub() raised += 1
         editor.SelectedIndex = 2
+        Assert.Equal(1, raised)
         Assert.Equal("1", g(0, 0).ToolTipText)
         Assert.Equal("A02", editor._Ketqua)
         Assert.True(g.EndEdit())
@@ -240,6 +253,26 @@ Public Class FormsTests
         Assert.False(back.Handled)
         Assert.True(g.EndEdit())
         Assert.Equal("12.5", g(0, 0).Value)
+    End Sub
+
+    <Fact>
+    Public Sub NumericColumnShowsStoredValuesWithoutMarkingThemChanged()
+        Dim t As New DataTable
+        t.Columns.Add("So")
+        t.Rows.Add("5")
+        t.Rows.Add(DBNull.Value)
+        Dim g As New DataGridView With {.AutoGenerateColumns = False}
+        F.Controls.Add(g)
+        g.Columns.Add(New Sac_Dtgv.NumericColumn With {.DataPropertyName = "So"})
+        g.DataSource = t
+        F.Show()
+        For Each r As Integer In {0, 1}
+            g.CurrentCell = g(0, r)
+            Assert.True(g.BeginEdit(False))
+            Assert.Equal(Convert.ToString(t.Rows(r)(0)), g.EditingControl.Text)
+            Assert.False(CType(g.EditingControl, IDataGridViewEditingControl).EditingControlValueChanged)
+            Assert.True(g.EndEdit())
+        Next
     End Sub
 
     <Fact>

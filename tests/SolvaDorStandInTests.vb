@@ -61,6 +61,8 @@ Public Class SolvaDorStandInTests
         Registry.CurrentUser.CreateSubKey(key).SetValue("", GetType(SolvaDorStandInTests).Assembly.Location)
         Try
             Assert.Equal("1.2.3.4", S.GetChromePath())
+            Registry.CurrentUser.CreateSubKey(key).SetValue("", "/khong/co/chrome.exe")
+            Assert.Equal("", S.GetChromePath())
         Finally
             Registry.CurrentUser.DeleteSubKeyTree(key)
         End Try

@@ -465,7 +465,8 @@ Public Class SolvaDor
     Public Function MoneyInWord(ByVal sSoTien1 As Double) As String
 
         Try
-            Dim sSoTien As String = sSoTien1.ToString()
+            ' Whole đồng, digits only: the sign is read out in front, a fraction is rounded.
+            Dim sSoTien As String = Math.Abs(sSoTien1).ToString("0")
             Dim sNone() As String = {"", "nghìn ", "triệu ", "tỷ ", "nghìn ", "triệu "}
             Dim sRowNum As String
             Dim sResult As String = ""
@@ -485,6 +486,7 @@ Public Class SolvaDor
                     i = i + 1
                 End If
             End While
+            If sSoTien1 < 0 AndAlso sResult <> "" Then sResult = "âm " & sResult
             sNumber = UCase(Microsoft.VisualBasic.Left(sResult, 1))
 
             Return (sNumber & Right(sResult, Len(sResult) - 1)).Trim & " đồng."
@@ -603,10 +605,10 @@ Public Class SolvaDor
     Public Function ConvertDatetoStringNgayThangNam(ByVal _st As Object) As String
 
         Dim bool As Boolean = True
-        _st = Convert.ToDateTime(_st)
         If IsNothing(_st) Then Return ""
         If IsDBNull(_st) Then Return ""
         Try
+            _st = Convert.ToDateTime(_st)
             bool = IsDate(_st)
             If (bool) Then
                 Dim _s As Date = _st
@@ -660,6 +662,7 @@ Public Class SolvaDor
             Case "DD/MM/YYYY"
                 Try
                     Date_return = DateSerial(_tach(2), _tach(1), _tach(0))
+                    If Date_return.Month <> CInt(_tach(1)) OrElse Date_return.Day <> CInt(_tach(0)) Then Return False
                     Return True
                 Catch ex As Exception
                     Return False
@@ -667,6 +670,7 @@ Public Class SolvaDor
             Case "MM/DD/YYYY"
                 Try
                     Date_return = DateSerial(_tach(2), _tach(0), _tach(1))
+                    If Date_return.Month <> CInt(_tach(0)) OrElse Date_return.Day <> CInt(_tach(1)) Then Return False
                     Return True
                 Catch ex As Exception
                     Return False
@@ -723,6 +727,7 @@ Public Class SolvaDor
                 End If
                 Try
                     _ngayreturn = DateSerial(_nam, _thang, _ngaykq)
+                    If _ngayreturn.Month <> _thang OrElse _ngayreturn.Day <> _ngaykq Then Return Now
                     Return _ngayreturn
                 Catch ex As Exception
                     Return Now
@@ -747,6 +752,7 @@ Public Class SolvaDor
                 End If
                 Try
                     _ngayreturn = DateSerial(_nam, _thang, _ngaykq)
+                    If _ngayreturn.Month <> _thang OrElse _ngayreturn.Day <> _ngaykq Then Return Now
                     Return _ngayreturn
                 Catch ex As Exception
                     Return Now
@@ -807,6 +813,7 @@ Public Class SolvaDor
                 End If
                 Try
                     Ngayreturn = DateSerial(_nam, _thang, _ngaykq)
+                    If Ngayreturn.Month <> _thang OrElse Ngayreturn.Day <> _ngaykq Then Return False
 
                     Return True
                 Catch ex As Exception
@@ -835,6 +842,7 @@ Public Class SolvaDor
                 End If
                 Try
                     Ngayreturn = DateSerial(_nam, _thang, _ngaykq)
+                    If Ngayreturn.Month <> _thang OrElse Ngayreturn.Day <> _ngaykq Then Return False
                     Return True
                 Catch ex As Exception
                     MsgBox(ex.Message)
@@ -884,7 +892,7 @@ Public Class SolvaDor
         Dim decryptor As ICryptoTransform = RijndaelCipher.CreateDecryptor()
         Dim encryptedText As Byte() = Convert.FromBase64String(textinput)
 
-        PlainText = Encoding.ASCII.GetString(decryptor.TransformFinalBlock(encryptedText, 0, encryptedText.Length))
+        PlainText = Encoding.UTF8.GetString(decryptor.TransformFinalBlock(encryptedText, 0, encryptedText.Length))
         Return PlainText
     End Function
     Public Function Encrypt(ByVal textIn As Object, ByVal passwordIn As Object) As String
@@ -907,7 +915,7 @@ Public Class SolvaDor
 
         Dim Encryptor As ICryptoTransform = RijndaelCipher.CreateEncryptor()
 
-        Dim EncryptedText As Byte() = Encoding.ASCII.GetBytes(Text1)
+        Dim EncryptedText As Byte() = Encoding.UTF8.GetBytes(Text1)
 
         CipherText = Convert.ToBase64String(Encryptor.TransformFinalBlock(EncryptedText, 0, EncryptedText.Length))
 
@@ -1338,6 +1346,7 @@ Public Class SolvaDor
         End Try
 
         If _Result = "" Then _Result = "C:\Program Files (x86)\Google\Chrome\Application\chrome.exe"
+        If Not File.Exists(_Result) Then Return ""
 
         Dim myFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(_Result.ToString())
 
@@ -1350,10 +1359,10 @@ Public Class SolvaDor
     Public Function GetIP() As String
         Dim publicip As String
         Try
-            Dim external As New WebClient()
-            publicip = external.DownloadString("http://checkip.dyndns.org")
-            publicip = New Regex("\b\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}\b").Match(publicip).Value
-            external.Dispose()
+            Using external As New WebClient()
+                publicip = external.DownloadString("http://checkip.dyndns.org")
+                publicip = New Regex("\b\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}\b").Match(publicip).Value
+            End Using
             Return publicip
         Catch ex As Exception
 
@@ -1367,13 +1376,13 @@ Public Class SolvaDor
         Dim Request As WebRequest = WebRequest.Create(mang)
         Request.Credentials = CredentialCache.DefaultCredentials
         Try
-            Dim Response As WebResponse = Request.GetResponse()
-            Using dataStream As Stream = Response.GetResponseStream()
-                Dim reader As New StreamReader(dataStream)
-                Dim responseFromServer As String = reader.ReadToEnd()
-                _IP = responseFromServer
+            Using Response As WebResponse = Request.GetResponse()
+                Using dataStream As Stream = Response.GetResponseStream()
+                    Dim reader As New StreamReader(dataStream)
+                    Dim responseFromServer As String = reader.ReadToEnd()
+                    _IP = responseFromServer
+                End Using
             End Using
-            Response.Close()
 
         Catch ex As Exception
         End Try

@@ -137,7 +137,7 @@ Public Class DgvMulCom
         Set(ByVal value As DataGridViewCell)
 
             'Ensure that the cell used for the template is a DgvMCboTextBoxCell.
-            If value IsNot Nothing AndAlso Not value.GetType().IsAssignableFrom(GetType(DgvMCboTextBoxCell)) Then
+            If value IsNot Nothing AndAlso Not GetType(DgvMCboTextBoxCell).IsAssignableFrom(value.GetType()) Then
 
                 Throw New InvalidCastException("Must be a ComboBoxCell")
 
@@ -393,7 +393,10 @@ Public Class DgvTextBoxCell
                 ctlTextBox._Masudung = columcbo._Masudung
             End If
 
+            ' The cell's own value is not a change: it does not mark the cell dirty.
+            ctlTextBox.EditingControlValueChanged = True
             ctlTextBox.Text = DaTa
+            ctlTextBox.EditingControlValueChanged = False
 
         End If
 

@@ -130,7 +130,6 @@ Public Class MultiComboCellTextBox
             _dataGridView.NotifyCurrentCellDirty(True)
 
             Me._valueChanged = True
-            MyBase.OnSelectedIndexChanged(e)
         Catch ez As Exception
 
         End Try

@@ -21,10 +21,13 @@ Friend Class NumericCellTextBox
         Me.ForeColor = dataGridViewCellStyle.ForeColor
         MyBase.BorderStyle = BorderStyle.None
         ' CType throws when the current cell is not a DgvTextBoxCell, so this editor must only be
-        ' hosted by that cell type. A Nothing value gives empty text through CStr.
+        ' hosted by that cell type. Nothing and DBNull give empty text. The stored value is shown
+        ' only until the user changes the text, and showing it does not mark the cell dirty.
         Dim themnguoi As DgvTextBoxCell = CType(_dataGridView.CurrentCell, DgvTextBoxCell)
-        If themnguoi IsNot Nothing Then
-            Me.Text = CStr(themnguoi.Value)
+        If themnguoi IsNot Nothing AndAlso Not _valueChanged Then
+            _valueChanged = True
+            Me.Text = Convert.ToString(themnguoi.Value)
+            _valueChanged = False
         End If
     End Sub
 

@@ -115,7 +115,7 @@ Public Class AlviNex
                     ' Columns are enumerated on the caller's table while they are removed from the
                     ' copy, so removing does not change the collection being looped over.
                     For Each column As DataColumn In _dt.Columns
-                        If _ArrayCot.Contains(column.ColumnName) = False Then
+                        If dieukien.Contains(column.ColumnName) = False Then
                             dtTemp.Columns.Remove(column.ColumnName)
                             dtTemp.AcceptChanges()
                         End If

@@ -334,12 +334,11 @@ Public Class Sac_Cbo
     Private Function Find_Value_fromString(st As String) As String
         If Dulieu IsNot Nothing AndAlso Dulieu.Rows.Count > 0 Then
 
-            ' Field(Of String) requires both the display column and the return column to be
-            ' String-typed; any other column type makes the cast throw. The comparison with st is
-            ' exact and case-sensitive.
+            ' Both columns are compared and returned as their text, whatever their type (an empty
+            ' cell gives ""). The comparison with st is exact and case-sensitive.
             Dim _Dulieu =
                         (From x As DataRow In Dulieu
-                        Select New With {._FieldCompare = x.Field(Of String)(CotHien_Ketqua), ._FieldReturn = x.Field(Of String)(Cotlay_Ketqua)}).Where(Function(s) s._FieldCompare = st)
+                        Select New With {._FieldCompare = x(CotHien_Ketqua).ToString, ._FieldReturn = x(Cotlay_Ketqua).ToString}).Where(Function(s) s._FieldCompare = st)
             ' FirstOrDefault gives Nothing when no row matches, so Ketqua becomes Nothing rather
             ' than "". When several rows share the same display text, the first one wins.
             Dim Ketqua As String = _Dulieu.Select(Function(h) h._FieldReturn).FirstOrDefault
@@ -373,6 +372,7 @@ Public Class Sac_Cbo
                 Strcheck &= "A"
             Next
             s = ConvertDouble(g.MeasureString(Strcheck, Me.Font).Width)
+            g.Dispose()
         End If
         ' The measured width is padded by 10% and converted to Integer on return. A column with no
         ' rows gives 0.
@@ -457,7 +457,9 @@ Public Class Sac_Cbo
                 ' combination, for example one that also includes Focus, falls to Case Else and is
                 ' painted as an unselected row.
                 Case (DrawItemState.NoAccelerator + DrawItemState.Selected), DrawItemState.Selected, (DrawItemState.NoAccelerator + DrawItemState.Selected + DrawItemState.NoFocusRect)
-                    e.Graphics.FillRectangle(New SolidBrush(Mau_dongchon), e.Bounds)
+                    Using nen As New SolidBrush(Mau_dongchon)
+                        e.Graphics.FillRectangle(nen, e.Bounds)
+                    End Using
                     If HienKedoc Then
                         Using myPen As New Pen(MauDuongke)
                             myPen.DashStyle = Drawing2D.DashStyle.Dot
@@ -487,9 +489,9 @@ Public Class Sac_Cbo
                                         Case "System.DateTime"
                                             Dim d As DateTime = ConvertDate(Dulieu.Rows(e.Index)(C))
                                             ' Dates are shown as day/month/year without leading
-                                            ' zeros. An empty or unparsable value shows the
-                                            ' current date, because ConvertDate falls back to Now.
+                                            ' zeros. An empty cell is shown blank.
                                             Str_Hienthi = d.Day & "/" & d.Month & "/" & d.Year
+                                            If IsDBNull(Dulieu.Rows(e.Index)(C)) Then Str_Hienthi = ""
                                             tbFlags = TextFormatFlags.Right Or TextFormatFlags.VerticalCenter Or TextFormatFlags.WordEllipsis
                                         Case "System.Double", "System.Int32", "System.Int64"
                                             Str_Hienthi = ConverNumberToString(Dulieu.Rows(e.Index)(C))
@@ -536,6 +538,7 @@ Public Class Sac_Cbo
                                                 Case "System.DateTime"
                                                     Dim d As DateTime = ConvertDate(Dulieu.Rows(e.Index - 1)(C))
                                                     Str_Hienthi = d.Day & "/" & d.Month & "/" & d.Year
+                                                    If IsDBNull(Dulieu.Rows(e.Index - 1)(C)) Then Str_Hienthi = ""
                                                     tbFlags = TextFormatFlags.Right Or TextFormatFlags.VerticalCenter Or TextFormatFlags.WordEllipsis
                                                 Case "System.Double", "System.Int32", "System.Int64"
                                                     Str_Hienthi = ConverNumberToString(Dulieu.Rows(e.Index - 1)(C))
@@ -565,7 +568,9 @@ Public Class Sac_Cbo
 
                     e.DrawFocusRectangle()
                 Case Else
-                    e.Graphics.FillRectangle(New SolidBrush(BackColor), e.Bounds)
+                    Using nen As New SolidBrush(BackColor)
+                        e.Graphics.FillRectangle(nen, e.Bounds)
+                    End Using
                     If HienKedoc Then
                         Using myPen As New Pen(MauDuongke)
                             myPen.DashStyle = Drawing2D.DashStyle.Dot
@@ -591,6 +596,7 @@ Public Class Sac_Cbo
                                         Case "System.DateTime"
                                             Dim d As DateTime = ConvertDate(Dulieu.Rows(e.Index)(C))
                                             Str_Hienthi = d.Day & "/" & d.Month & "/" & d.Year
+                                            If IsDBNull(Dulieu.Rows(e.Index)(C)) Then Str_Hienthi = ""
                                             tbFlags = TextFormatFlags.Right Or TextFormatFlags.VerticalCenter Or TextFormatFlags.WordEllipsis
                                         Case "System.Double", "System.Int32", "System.Int64"
                                             Str_Hienthi = ConverNumberToString(Dulieu.Rows(e.Index)(C))
@@ -636,6 +642,7 @@ Public Class Sac_Cbo
                                             Case "System.DateTime"
                                                 Dim d As DateTime = ConvertDate(Dulieu.Rows(e.Index - 1)(C))
                                                 Str_Hienthi = d.Day & "/" & d.Month & "/" & d.Year
+                                                If IsDBNull(Dulieu.Rows(e.Index - 1)(C)) Then Str_Hienthi = ""
                                                 tbFlags = TextFormatFlags.Right Or TextFormatFlags.VerticalCenter Or TextFormatFlags.WordEllipsis
                                             Case "System.Double", "System.Int32", "System.Int64"
                                                 Str_Hienthi = ConverNumberToString(Dulieu.Rows(e.Index - 1)(C))
@@ -759,7 +766,7 @@ Public Class Sac_Cbo
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
         If e.KeyCode = Keys.Delete Then
             ' Delete is blocked unless the whole text is selected. Deleting the whole text clears
-            ' the selection and sets _keyupdown, which changes only here.
+            ' the selection and sets _keyupdown until the key is released (OnKeyUp).
             If Not Me.Text = Me.SelectedText Then
                 _keyupdown = False
                 e.Handled = True
@@ -786,8 +793,8 @@ Public Class Sac_Cbo
                 Case Keys.X
                     Try
                         Clipboard.SetText(Me.SelectedText)
-                        ' Replace removes every occurrence of the selected text from Text.
-                        Me.Text = Me.Text.Replace(Me.SelectedText, "")
+                        ' Only the selected run is removed from Text.
+                        Me.Text = Me.Text.Remove(Me.SelectionStart, Me.SelectionLength)
                     Catch ex As Exception
 
                     End Try
@@ -891,9 +898,10 @@ Public Class Sac_Cbo
 
             End If
         End If
-        ' The flag is reset after every KeyUp, so completion only follows a key that OnKeyPress
+        ' The flags are reset after every KeyUp, so completion only follows a key that OnKeyPress
         ' accepted.
         _pressedKey = False
+        _keyupdown = False
 
     End Sub
     Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
@@ -907,8 +915,8 @@ Public Class Sac_Cbo
             Case Else
                 Select Case _keyupdown
                     Case keyUp
-                        ' After a Delete, landing on the create-new entry moves on to the first
-                        ' data row, or to no selection when the list has no rows.
+                        ' While a Delete of the whole text is down, landing on the create-new entry
+                        ' moves on to the first data row, or to no selection when the list has no rows.
                         If SelectedIndex = 0 Then
                             If Me.Items.Count > 1 Then
                                 SelectedIndex = 1
