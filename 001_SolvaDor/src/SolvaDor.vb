@@ -254,7 +254,6 @@ Public Class SolvaDor
                 Return 0
             End If
             Dim decimalSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-            Dim groupSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.PercentGroupSeparator
             Dim _strtemp As String = _s
             If Not (_s = "") Then
                 _strtemp = _strtemp.Replace(".", "")
@@ -467,7 +466,7 @@ Public Class SolvaDor
         Try
             ' Whole đồng, digits only: the sign is read out in front, a fraction is rounded.
             Dim sSoTien As String = Math.Abs(sSoTien1).ToString("0")
-            Dim sNone() As String = {"", "nghìn ", "triệu ", "tỷ ", "nghìn ", "triệu "}
+            Dim sUnits() As String = {"", "nghìn ", "triệu ", "tỷ ", "nghìn ", "triệu "}
             Dim sRowNum As String
             Dim sResult As String = ""
             Dim i As Byte
@@ -477,10 +476,10 @@ Public Class SolvaDor
                 If (sSoTien.Length <> 0) Then
                     sRowNum = getNum(sSoTien)
                     sSoTien = Left(sSoTien, sSoTien.Length - sRowNum.Length)
-                    sNumber = setNum(sRowNum)
+                    sNumber = numInWords(sRowNum)
                     sRowNum = sNumber
                     If Not sRowNum.Equals("") Then
-                        sNumber = sNumber + sNone(i)
+                        sNumber = sNumber + sUnits(i)
                         sResult = sNumber + sResult
                     End If
                     i = i + 1
@@ -505,18 +504,18 @@ Public Class SolvaDor
         End If
 
     End Function
-    Private Function setNum(ByVal sSoTienIn As Object) As String
+    Private Function numInWords(ByVal sSoTienIn As Object) As String
         Dim Value As String = ConvertTo_String(sSoTienIn)
         Dim sResult As String = ""
-        Dim phay As Boolean
-        Dim nhay As Boolean
+        Dim linh As Boolean
+        Dim muoi As Boolean
         Dim nTemp As String = Value
-        Dim sNone() As String = {"không ", "một ", "hai ", "ba ", "bốn ", "năm ", "sáu ", "bảy ", "tám ", "chín "}
+        Dim sDigits() As String = {"không ", "một ", "hai ", "ba ", "bốn ", "năm ", "sáu ", "bảy ", "tám ", "chín "}
 
         If Value.Length = 3 Then
             If (Left(Value, 1) = 0 And Left(Right(Value, 2), 1) = 0 And Right(Value, 1) = 0) Then
             Else
-                sResult = sNone(Left(Value, 1)) & "trăm "
+                sResult = sDigits(Left(Value, 1)) & "trăm "
 
             End If
 
@@ -529,30 +528,30 @@ Public Class SolvaDor
                     sResult = sResult & "linh "
                 End If
 
-                phay = True
+                linh = True
             Else
                 If Left(Value, 1) = 1 Then
                     sResult = sResult & "mười "
                 Else
-                    sResult = sResult & sNone(Left(Value, 1)) & "mươi "
-                    nhay = True
+                    sResult = sResult & sDigits(Left(Value, 1)) & "mươi "
+                    muoi = True
                 End If
             End If
 
             Value = Right(Value, 1)
         End If
         If Not Right(Value, 1) = 0 Then
-            If Left(Value, 1) = 5 And Not phay = True Then
+            If Left(Value, 1) = 5 And Not linh = True Then
                 If nTemp.Length = 1 Then
                     sResult = sResult & "năm "
                 Else
                     sResult = sResult & "lăm "
                 End If
             Else
-                If Left(Value, 1) = 1 And nhay = True And Not phay = True And Not sResult = "" Then
+                If Left(Value, 1) = 1 And muoi = True And Not linh = True And Not sResult = "" Then
                     sResult = sResult & "mốt "
                 Else
-                    sResult = sResult & sNone(Left(Value, 1)) & ""
+                    sResult = sResult & sDigits(Left(Value, 1))
                 End If
             End If
 
@@ -604,13 +603,11 @@ Public Class SolvaDor
     End Function
     Public Function ConvertDatetoStringNgayThangNam(ByVal _st As Object) As String
 
-        Dim bool As Boolean = True
         If IsNothing(_st) Then Return ""
         If IsDBNull(_st) Then Return ""
         Try
             _st = Convert.ToDateTime(_st)
-            bool = IsDate(_st)
-            If (bool) Then
+            If IsDate(_st) Then
                 Dim _s As Date = _st
                 Return "Ngày " & _s.Day & " tháng " & _s.Month & " năm " & _s.Year
             Else
@@ -774,7 +771,6 @@ Public Class SolvaDor
         _nam = 0
         _thang = 0
         _ngaykq = 0
-        Dim _ngayreturn As DateTime
 
         If _ngay.Trim <> "" Then
             If _ngay.Contains("/") = False Then
@@ -915,9 +911,9 @@ Public Class SolvaDor
 
         Dim Encryptor As ICryptoTransform = RijndaelCipher.CreateEncryptor()
 
-        Dim EncryptedText As Byte() = Encoding.UTF8.GetBytes(Text1)
+        Dim TextBytes As Byte() = Encoding.UTF8.GetBytes(Text1)
 
-        CipherText = Convert.ToBase64String(Encryptor.TransformFinalBlock(EncryptedText, 0, EncryptedText.Length))
+        CipherText = Convert.ToBase64String(Encryptor.TransformFinalBlock(TextBytes, 0, TextBytes.Length))
 
         Return CipherText
     End Function
@@ -962,11 +958,11 @@ Public Class SolvaDor
 
         ''Transform the specified region of bytes.
 
-        Dim plainText As Byte() = Convert.FromBase64String(encryptedtext)
+        Dim encryptedBytes As Byte() = Convert.FromBase64String(encryptedtext)
         Dim ms As New MemoryStream()
         Dim cs As New CryptoStream(ms, TripleDes.CreateDecryptor(), CryptoStreamMode.Write)
 
-        cs.Write(plainText, 0, plainText.Length)
+        cs.Write(encryptedBytes, 0, encryptedBytes.Length)
         cs.FlushFinalBlock()
 
         ''Return the new string
@@ -986,7 +982,7 @@ Public Class SolvaDor
     Private Function TruncateHash(ByVal keyIn As Object, ByVal lengthIn As Object) As Byte()
 
         Dim key As String = ConvertTo_String(keyIn)
-        Dim length As String = ConvertTo_Double(lengthIn)
+        Dim length As Integer = ConvertTo_Double(lengthIn)
         Dim sha1 As New SHA1CryptoServiceProvider()
 
         ''Hash the key
@@ -1029,8 +1025,7 @@ Public Class SolvaDor
             Using sw As New StringWriter()
                 Using xmlTextWriter As New XmlTextWriter(sw)
                     xmlDoc.WriteTo(xmlTextWriter)
-                    Dim xmlDocString As String = sw.ToString()
-                    Return xmlDocString
+                    Return sw.ToString()
                 End Using
             End Using
         Catch ex As Exception
@@ -1047,8 +1042,7 @@ Public Class SolvaDor
     ''' <returns></returns>
     Public Function SaveToDB(ByVal fullfilenameIn As Object) As String
         Dim fullfilename As String = ConvertTo_String(fullfilenameIn)
-        Dim filedata As String = Convert.ToBase64String(File.ReadAllBytes(fullfilename))
-        Return filedata
+        Return Convert.ToBase64String(File.ReadAllBytes(fullfilename))
     End Function
 
     Public Sub LoadFromDB(ByVal filedataIn As Object, ByVal Path_fullfilenameIn As Object)
@@ -1086,12 +1080,9 @@ Public Class SolvaDor
     End Function
     Public Function GetTempFilePathWithExtension(ByVal [extension] As String) As String
         If [extension] = "" Then
-            Dim Rss As String = Guid.NewGuid.ToString()
-
-            Return Rss
+            Return Guid.NewGuid.ToString()
         End If
-        Dim path = Guid.NewGuid.ToString() + "." + [extension]
-        Return path
+        Return Guid.NewGuid.ToString() + "." + [extension]
     End Function
     Public Sub releaseObject(ByVal obj As Object)
         Try
@@ -1348,7 +1339,7 @@ Public Class SolvaDor
         If _Result = "" Then _Result = "C:\Program Files (x86)\Google\Chrome\Application\chrome.exe"
         If Not File.Exists(_Result) Then Return ""
 
-        Dim myFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(_Result.ToString())
+        Dim myFileVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(_Result)
 
         Return ConvertTo_String(myFileVersionInfo.FileVersion)
     End Function
@@ -1379,8 +1370,7 @@ Public Class SolvaDor
             Using Response As WebResponse = Request.GetResponse()
                 Using dataStream As Stream = Response.GetResponseStream()
                     Dim reader As New StreamReader(dataStream)
-                    Dim responseFromServer As String = reader.ReadToEnd()
-                    _IP = responseFromServer
+                    _IP = reader.ReadToEnd()
                 End Using
             End Using
 
@@ -1412,7 +1402,6 @@ Public Class SolvaDor
 
 
     Public Function HDD_Serial() As String
-        Dim Serial_today As String = ""
         Dim Serial_HD As String = ""
         Try
             Dim searcher As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_DiskDrive")
@@ -1432,9 +1421,9 @@ Public Class SolvaDor
         Dim _SerialNumber As String = ""
         Try
             Dim objClass As New System.Management.ManagementClass("Win32_DiskDrive")
-            Dim objBoard As System.Management.ManagementObjectCollection = objClass.GetInstances()
-            Dim ListSerial As New List(Of String)(objBoard.Count)
-            For Each objItem As System.Management.ManagementObject In objBoard
+            Dim objDisks As System.Management.ManagementObjectCollection = objClass.GetInstances()
+            Dim ListSerial As New List(Of String)(objDisks.Count)
+            For Each objItem As System.Management.ManagementObject In objDisks
                 Try
                     _SerialNumber = ConvertTo_String(objItem("SerialNumber")).Replace(" ", String.Empty)
                     ListSerial.Add(_SerialNumber)
