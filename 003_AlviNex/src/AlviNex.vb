@@ -82,7 +82,6 @@ Public Class AlviNex
         Dim TenCot As String = ConvertToString(TenCotIn)
         ' Distinct - Remove Column  
         Dim dt As DataTable = Nothing
-        TenCot = ConvertToString(TenCot)
         ' A null or row-less table returns Nothing, not an empty table.
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
             Dim dtTemp As DataTable
@@ -102,7 +101,6 @@ Public Class AlviNex
         Dim _ArrayCot As String = ConvertToString(_ArrayCotIn)
         ' Distinct - Remove Column  
         Dim dt As DataTable = Nothing
-        _ArrayCot = ConvertToString(_ArrayCot)
         If _dt IsNot Nothing AndAlso _dt.Rows.Count > 0 Then
             Dim dtTemp As DataTable
             dtTemp = _dt.Copy()
@@ -132,7 +130,7 @@ Public Class AlviNex
 #Region "FILTER dataTable - string - Datatable "
     Public Function Filter_Database(_Datatable As DataTable, _DieuKienIn As Object) As DataTable
         Dim _DieuKien As String = ConvertToString(_DieuKienIn)
-        Dim _Data_Table_1 As DataTable = Nothing
+        Dim _Ketqua As DataTable = Nothing
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
 
             Try
@@ -142,7 +140,7 @@ Public Class AlviNex
                 ' and a malformed expression or unknown column returns Nothing.
                 dv.RowFilter = _DieuKien
                 Using dv
-                    _Data_Table_1 = dv.ToTable()
+                    _Ketqua = dv.ToTable()
                 End Using
 
             Catch ex As Exception
@@ -150,7 +148,7 @@ Public Class AlviNex
             End Try
 
         End If
-        Return _Data_Table_1
+        Return _Ketqua
     End Function
 
 #End Region
@@ -161,7 +159,7 @@ Public Class AlviNex
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         ' An empty search value always answers False, even when cells are empty.
-        If ConvertToString(_VarCompare) = "" Then
+        If _VarCompare = "" Then
             Return False
         End If
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
@@ -171,7 +169,7 @@ Public Class AlviNex
                     ' Cells are trimmed and stripped of control characters before a
                     ' case-insensitive compare. A missing column throws, and the method answers
                     ' False.
-                    Dim _query = _Datatable.AsEnumerable.Where(Function(c) ConvertToString(c.Field(Of Object)(_FieldCompare)).ToUpper = _VarCompare.ToUpper).[Select](Function(c) c)
+                    Dim _query = _Datatable.AsEnumerable.Where(Function(c) ConvertToString(c.Field(Of Object)(_FieldCompare)).ToUpper = _VarCompare.ToUpper)
                     If _query IsNot Nothing AndAlso _query.Count > 0 Then
                         Return True
                     Else
@@ -197,7 +195,7 @@ Public Class AlviNex
             Try
                 If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
                     Dim _query = _Datatable.AsEnumerable.Where(Function(c) ConvertToString(c.Field(Of Object)(_FieldCompare1)).ToUpper = _VarCompare1.ToUpper _
-                                                          AndAlso ConvertToString(c.Field(Of Object)(_FieldCompare2)).ToUpper = _VarCompare2.ToUpper).[Select](Function(c) c)
+                                                          AndAlso ConvertToString(c.Field(Of Object)(_FieldCompare2)).ToUpper = _VarCompare2.ToUpper)
                     If _query IsNot Nothing AndAlso _query.Count > 0 Then
                         Return True
                     Else
@@ -311,7 +309,7 @@ Public Class AlviNex
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
         ' Only the first matching row is read. Later matches are ignored.
-        If ConvertToString(_VarCompare) = "" Then
+        If _VarCompare = "" Then
             Return ""
         End If
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
@@ -378,7 +376,7 @@ Public Class AlviNex
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
-        If ConvertToString(_VarCompare) = "" Then
+        If _VarCompare = "" Then
             Return 0
         End If
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
@@ -396,7 +394,7 @@ Public Class AlviNex
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare As String = ConvertToString(_FieldCompareIn)
         Dim _VarCompare As String = ConvertToString(_VarCompareIn)
-        If ConvertToString(_VarCompare) = "" Then
+        If _VarCompare = "" Then
             Return 0
         End If
         If _Datatable IsNot Nothing AndAlso _Datatable.Rows.Count > 0 Then
@@ -478,7 +476,6 @@ Public Class AlviNex
     End Function
 
     Public Function Get_Sum2If_Var1_Double_Var2_String_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1 As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
-        Dim _VarCompare_1 = _VarCompare1
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
         Dim _FieldCompare2 As String = ConvertToString(_FieldCompare2In)
@@ -487,7 +484,7 @@ Public Class AlviNex
             Try
                 ' The first value is compared exactly as passed, without ConvertToDouble. The
                 ' string test is exact and case-sensitive.
-                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare_1) AndAlso row.Field(Of String)(_FieldCompare2) = _VarCompare2).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
+                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare1) AndAlso row.Field(Of String)(_FieldCompare2) = _VarCompare2).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
                 Return _result
             Catch ex As Exception
 
@@ -496,7 +493,6 @@ Public Class AlviNex
         Return 0
     End Function
     Public Function Get_Sum2If_Double_from_datatable(_Datatable As DataTable, _FieldReturnIn As Object, _FieldCompare1In As Object, _VarCompare1 As Object, _FieldCompare2In As Object, _VarCompare2In As Object) As Double
-        Dim _VarCompare_1 = _VarCompare1
         Dim _VarCompare2 As Double = ConvertToDouble(_VarCompare2In)
         Dim _FieldReturn As String = ConvertToString(_FieldReturnIn)
         Dim _FieldCompare1 As String = ConvertToString(_FieldCompare1In)
@@ -505,7 +501,7 @@ Public Class AlviNex
             Try
                 ' Only the second value goes through ConvertToDouble. Text that is blank or not a
                 ' number becomes 0, so it matches cells holding 0.
-                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare_1) AndAlso If(row.Field(Of Double?)(_FieldCompare2) = _VarCompare2, False)).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
+                Dim _result As Double = _Datatable.AsEnumerable().Where(Function(row) CBool(row.Field(Of Double?)(_FieldCompare1) = _VarCompare1) AndAlso If(row.Field(Of Double?)(_FieldCompare2) = _VarCompare2, False)).Sum(Function(row) row.Field(Of Double?)(_FieldReturn))
                 Return _result
             Catch ex As Exception
 
