@@ -51,7 +51,7 @@ Public Class Sac_Cbo
     Private Shared Function MoveWindow(hWnd As IntPtr, X As Integer, Y As Integer, nWidth As Integer, nHeight As Integer, bRepaint As Boolean) As Boolean
     End Function
 
-    Private Sub ComboEx_HandleCreated(sender As Object, e As EventArgs) Handles MyClass.HandleCreated
+    Private Sub Sac_Cbo_HandleCreated(sender As Object, e As EventArgs) Handles MyClass.HandleCreated
         Dim info As New COMBOBOXINFO()
         ' cbSize must hold the structure size before the call, or GetComboBoxInfo fails and the
         ' handle is not stored.
@@ -336,13 +336,12 @@ Public Class Sac_Cbo
 
             ' Both columns are compared and returned as their text, whatever their type (an empty
             ' cell gives ""). The comparison with st is exact and case-sensitive.
-            Dim _Dulieu =
+            Dim matches =
                         (From x As DataRow In Dulieu
                         Select New With {._FieldCompare = x(CotHien_Ketqua).ToString, ._FieldReturn = x(Cotlay_Ketqua).ToString}).Where(Function(s) s._FieldCompare = st)
-            ' FirstOrDefault gives Nothing when no row matches, so Ketqua becomes Nothing rather
+            ' FirstOrDefault gives Nothing when no row matches, so the result is Nothing rather
             ' than "". When several rows share the same display text, the first one wins.
-            Dim Ketqua As String = _Dulieu.Select(Function(h) h._FieldReturn).FirstOrDefault
-            Return Ketqua
+            Return matches.Select(Function(h) h._FieldReturn).FirstOrDefault
         Else
             Return ""
         End If
@@ -352,7 +351,6 @@ Public Class Sac_Cbo
         If Dulieu IsNot Nothing AndAlso Dulieu.Rows.Count > 0 Then
             ' Check text
             Dim g As Graphics = Graphics.FromHwnd(Me.Handle)
-            Dim hasImage As Boolean = False
 
             ' The width is based on the longest text in the column, not on pixel sizes. It is
             ' measured as a run of "A" characters of that length, clamped to 5..50. Numbers get a
@@ -692,18 +690,18 @@ Public Class Sac_Cbo
                 _pressedKey = True
                 ' When the whole text is selected, Backspace clears the selection first, so the
                 ' old row's value is not kept.
-                If Asc(e.KeyChar) = CShort(Keys.Back) Then
+                If Asc(e.KeyChar) = Keys.Back Then
                     If Me.SelectedText = Me.Text Then
                         Me.SelectedIndex = -1
                     End If
                 End If
                 ' In DropDown style Enter is swallowed here; OnKeyDown turns it into a Tab.
-                If Asc(e.KeyChar) = CShort(Keys.Return) Then
+                If Asc(e.KeyChar) = Keys.Return Then
                     e.Handled = True
                 End If
             Case Else
 
-                If Asc(e.KeyChar) = CShort(Keys.Back) Then
+                If Asc(e.KeyChar) = Keys.Back Then
                     If Me.SelectedText = Me.Text Then
                         _pressedKey = True
                         Me.SelectedIndex = -1
@@ -802,17 +800,17 @@ Public Class Sac_Cbo
                     Try
                         ' The clipboard text is inserted at the selection start and nothing is
                         ' replaced. The caret ends at the start of the pasted text.
-                        Dim S As Integer = Me.SelectionStart
-                        Me.Select(0, S)
-                        Dim S1 As String = Me.SelectedText
-                        Me.Select(S, Me.Text.Length)
-                        Dim S2 As String = Me.SelectedText
-                        Dim S3 As String = S1 & Clipboard.GetText(TextDataFormat.UnicodeText) & S2
+                        Dim caret As Integer = Me.SelectionStart
+                        Me.Select(0, caret)
+                        Dim before As String = Me.SelectedText
+                        Me.Select(caret, Me.Text.Length)
+                        Dim after As String = Me.SelectedText
+                        Dim pasted As String = before & Clipboard.GetText(TextDataFormat.UnicodeText) & after
                         ' Clearing and then setting Text raises TextChanged twice, and Ketqua is
                         ' recomputed each time.
                         Me.Text = ""
-                        Me.Text = S3
-                        Me.SelectionStart = S
+                        Me.Text = pasted
+                        Me.SelectionStart = caret
                     Catch ex As Exception
 
                     End Try
@@ -905,16 +903,13 @@ Public Class Sac_Cbo
 
     End Sub
     Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
-        ' keyUp is always True, so the Case keyUp branch below runs exactly when _keyupdown is
-        ' True.
-        Dim keyUp As Boolean = True
         Select Case Noidung_Taomoi
             Case ""
                 ' Without a create-new entry, Ketqua follows the text on every change.
                 Ketqua = Find_Value_fromString(Me.Text)
             Case Else
                 Select Case _keyupdown
-                    Case keyUp
+                    Case True
                         ' While a Delete of the whole text is down, landing on the create-new entry
                         ' moves on to the first data row, or to no selection when the list has no rows.
                         If SelectedIndex = 0 Then
@@ -941,14 +936,13 @@ Public Class Sac_Cbo
         MyBase.OnTextChanged(e)
     End Sub
     Protected Overrides Sub OnSelectedIndexChanged(ByVal e As System.EventArgs)
-        Dim keyUp As Boolean = True
         If Items.Count > 0 Then
             Select Case Noidung_Taomoi
                 Case ""
                     Ketqua = Find_Value_fromString(Me.Text)
                 Case Else
                     Select Case _keyupdown
-                        Case keyUp
+                        Case True
                             If SelectedIndex = 0 Then
                                 If Me.Items.Count > 1 Then
                                     ' Setting SelectedIndex here raises this handler again. The
@@ -1051,12 +1045,11 @@ Public Class Sac_Cbo
         ' The incoming number text is split on the current culture's decimal separator, because
         ' the Double was turned into text with that culture.
         Dim autoChangeDecimal_SEPARATOR As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-        Dim autoChangeGroup_SEPARATOR As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.PercentGroupSeparator
         Dim DauhangnganEN As String = ","
 
         ' A "." grouping character gives "," as the decimal mark. Any other argument switches to
         ' "," grouping and "." decimal.
-        If CStr(DauhangnganVN) = "." Then
+        If DauhangnganVN = "." Then
             DauhangnganEN = ","
         Else
             DauhangnganVN = ","
