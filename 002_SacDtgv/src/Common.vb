@@ -64,27 +64,27 @@ Public Class DgvMCboTextBoxCell
         Dim ctlTextBox As MultiComboCellTextBox = CType(DataGridView.EditingControl, MultiComboCellTextBox)
         If (ctlTextBox IsNot Nothing) Then
 
-            Dim DaTa As String = TryCast(initialFormattedValue, String)
+            Dim initialText As String = TryCast(initialFormattedValue, String)
 
-            Dim columcbo As DgvMulCom = TryCast(OwningColumn, DgvMulCom)
-            If (columcbo IsNot Nothing) Then
-                ctlTextBox._Noidung_Taomoi = columcbo._Noidung_Taomoi
-                ctlTextBox._Mau_Noidung_Taomoi = columcbo._Mau_Noidung_Taomoi
-                ctlTextBox._Docao_Dong = columcbo._Docao_Dong
-                ctlTextBox._CotHien_Ketqua = columcbo._CotHien_Ketqua
-                ctlTextBox._MauDuongke = columcbo._MauDuongke
-                ctlTextBox._HienKedoc = columcbo._HienKedoc
-                ctlTextBox._Mau_dongchon = columcbo._Mau_dongchon
-                ctlTextBox._HienKengang = columcbo._HienKengang
-                ctlTextBox._Cotlay_Ketqua = columcbo._Cotlay_Ketqua
-                ctlTextBox._Ketqua = columcbo._Ketqua
-                ctlTextBox._Masudung = columcbo._Masudung
-                ctlTextBox._Dulieu = columcbo._Dulieu
-                ctlTextBox._Form_Kichhoat = columcbo._Form_Kichhoat
+            Dim column As DgvMulCom = TryCast(OwningColumn, DgvMulCom)
+            If (column IsNot Nothing) Then
+                ctlTextBox._Noidung_Taomoi = column._Noidung_Taomoi
+                ctlTextBox._Mau_Noidung_Taomoi = column._Mau_Noidung_Taomoi
+                ctlTextBox._Docao_Dong = column._Docao_Dong
+                ctlTextBox._CotHien_Ketqua = column._CotHien_Ketqua
+                ctlTextBox._MauDuongke = column._MauDuongke
+                ctlTextBox._HienKedoc = column._HienKedoc
+                ctlTextBox._Mau_dongchon = column._Mau_dongchon
+                ctlTextBox._HienKengang = column._HienKengang
+                ctlTextBox._Cotlay_Ketqua = column._Cotlay_Ketqua
+                ctlTextBox._Ketqua = column._Ketqua
+                ctlTextBox._Masudung = column._Masudung
+                ctlTextBox._Dulieu = column._Dulieu
+                ctlTextBox._Form_Kichhoat = column._Form_Kichhoat
             End If
             ' Text is assigned after the column settings, so the editor already holds the column's
             ' DataTable and column indexes when its text is set.
-            ctlTextBox.Text = ConvertString(DaTa)
+            ctlTextBox.Text = ConvertString(initialText)
         Else
             ctlTextBox.Text = ""
         End If
@@ -310,9 +310,9 @@ Public Class DgvMulCom
     ''' </summary>
     Public Overrides Function Clone() As Object
 
-        Dim dataGrid As DgvMulCom = DirectCast(MyBase.Clone(), DgvMulCom)
+        Dim column As DgvMulCom = DirectCast(MyBase.Clone(), DgvMulCom)
 
-        With dataGrid
+        With column
             ' assign here any new property defined on your custom column
             ' to make sure that clone contains the same values of this column
 
@@ -331,7 +331,7 @@ Public Class DgvMulCom
             ._Form_Kichhoat = Me._Form_Kichhoat
         End With
 
-        Return dataGrid
+        Return column
 
     End Function
 
@@ -386,16 +386,16 @@ Public Class DgvTextBoxCell
         Dim ctlTextBox As NumericCellTextBox = CType(DataGridView.EditingControl, NumericCellTextBox)
         If (ctlTextBox IsNot Nothing) Then
 
-            Dim DaTa As String = TryCast(initialFormattedValue, String)
+            Dim initialText As String = TryCast(initialFormattedValue, String)
 
-            Dim columcbo As NumericColumn = TryCast(OwningColumn, NumericColumn)
-            If (columcbo IsNot Nothing) Then
-                ctlTextBox._Masudung = columcbo._Masudung
+            Dim column As NumericColumn = TryCast(OwningColumn, NumericColumn)
+            If (column IsNot Nothing) Then
+                ctlTextBox._Masudung = column._Masudung
             End If
 
             ' The cell's own value is not a change: it does not mark the cell dirty.
             ctlTextBox.EditingControlValueChanged = True
-            ctlTextBox.Text = DaTa
+            ctlTextBox.Text = initialText
             ctlTextBox.EditingControlValueChanged = False
 
         End If
@@ -459,9 +459,9 @@ Public Class NumericColumn
     ''' </summary>
     Public Overrides Function Clone() As Object
 
-        Dim dataGrid As NumericColumn = DirectCast(MyBase.Clone(), NumericColumn)
+        Dim column As NumericColumn = DirectCast(MyBase.Clone(), NumericColumn)
 
-        With dataGrid
+        With column
             ' assign here any new property defined on your custom column
             ' to make sure that clone contains the same values of this column
 
@@ -469,7 +469,7 @@ Public Class NumericColumn
 
         End With
 
-        Return dataGrid
+        Return column
 
     End Function
 

@@ -130,7 +130,7 @@ Public Class MultiComboCellTextBox
             _dataGridView.NotifyCurrentCellDirty(True)
 
             Me._valueChanged = True
-        Catch ez As Exception
+        Catch ex As Exception
 
         End Try
 

@@ -23,10 +23,10 @@ Friend Class NumericCellTextBox
         ' CType throws when the current cell is not a DgvTextBoxCell, so this editor must only be
         ' hosted by that cell type. Nothing and DBNull give empty text. The stored value is shown
         ' only until the user changes the text, and showing it does not mark the cell dirty.
-        Dim themnguoi As DgvTextBoxCell = CType(_dataGridView.CurrentCell, DgvTextBoxCell)
-        If themnguoi IsNot Nothing AndAlso Not _valueChanged Then
+        Dim cell As DgvTextBoxCell = CType(_dataGridView.CurrentCell, DgvTextBoxCell)
+        If cell IsNot Nothing AndAlso Not _valueChanged Then
             _valueChanged = True
-            Me.Text = Convert.ToString(themnguoi.Value)
+            Me.Text = Convert.ToString(cell.Value)
             _valueChanged = False
         End If
     End Sub
@@ -86,17 +86,17 @@ Friend Class NumericCellTextBox
     End Property
 
     Public Function GetEditingControlFormattedValue(context As DataGridViewDataErrorContexts) As Object Implements IDataGridViewEditingControl.GetEditingControlFormattedValue
-        Dim nrv As Object
+        Dim formattedValue As Object
         ' Any exception while reading the text gives an empty string instead of failing the
         ' commit.
         Try
-            nrv = MyBase.Text
+            formattedValue = MyBase.Text
         Catch ex As Exception
-            nrv = ""
+            formattedValue = ""
 
         End Try
 
-        Return nrv
+        Return formattedValue
 
     End Function
 
